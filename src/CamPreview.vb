@@ -10,13 +10,16 @@ Public Class CamPreview
     ''' </summary>
     Private WithEvents tmrCamera As New Timer With {.Interval = 40}
     Public SeiteAnfuegen As Boolean = False
+    Private liveOcrAktiv As Boolean = False
 
 
     ' ======================================================================
     ' Einstellungen
     ' ======================================================================
 
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Short
+    Private Shared Function GetAsyncKeyState(ByVal vKey As Integer) As Short
+        Return User32.GetAsyncKeyState(vKey)
+    End Function
 
     ' ======================================================================
     ' Ereignisse
@@ -159,6 +162,37 @@ Public Class CamPreview
 
     End Function
 
+    ''' <summary>
+    ''' Öffnet die Kamera cameraIndex (neu); der Timer läuft, sobald sie offen ist.
+    ''' </summary>
+    Public Sub cbCamera_SelectedIndexChanged(sender As Object, e As EventArgs)
+
+        If IsDisposed Then Exit Sub
+
+        tmrCamera.Stop()
+
+        If camera IsNot Nothing Then
+
+            camera.Release()
+            camera.Dispose()
+
+        End If
+
+        camera = New VideoCapture(cameraIndex, VideoCaptureAPIs.DSHOW)
+
+        If camera.IsOpened Then tmrCamera.Start()
+
+    End Sub
+
+    ''' <summary>
+    ''' Live-OCR ein/aus: eingeschaltet wird das erste gezeigte Bild wie mit Enter übernommen.
+    ''' </summary>
+    Public Sub ToggleLiveOcr()
+
+        liveOcrAktiv = Not liveOcrAktiv
+
+    End Sub
+
     Private Sub tmrCamera_Tick(sender As Object, e As EventArgs) Handles tmrCamera.Tick
 
         ' Ctrl abfragen
@@ -215,6 +249,14 @@ Public Class CamPreview
                 End If
 
             End Using
+
+            If liveOcrAktiv Then
+
+                liveOcrAktiv = False
+                UebernehmeKamerabild(SeiteAnfuegen)
+                Me.Close()
+
+            End If
 
         End If
 

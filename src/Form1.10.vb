@@ -303,6 +303,30 @@ Partial Public Class Form1
         Return Await Task.Run(Function() AnalysiereScanSeite_inThread(datei))
     End Function
 
+    ''' <summary>
+    ''' Erkennt die Seite in allen vier Lagen und behält die Lage, deren Text am deutlichsten
+    ''' einer Sprache zugeordnet wird. Eine Datei, die nicht gelesen werden kann, gibt Nothing.
+    ''' </summary>
+    Private Function AnalysiereScanSeite_inThread(datei As String) As OCRSeitenErgebnis
+        Dim engine = Windows.Media.Ocr.OcrEngine.TryCreateFromUserProfileLanguages()
+        Dim bestes As OCRSeitenErgebnis = Nothing
+        Dim besterScore As Integer = -1
+        For Each rot In {Windows.Graphics.Imaging.BitmapRotation.None, Windows.Graphics.Imaging.BitmapRotation.Clockwise180Degrees,
+                         Windows.Graphics.Imaging.BitmapRotation.Clockwise90Degrees, Windows.Graphics.Imaging.BitmapRotation.Clockwise270Degrees}
+            Dim ergebnis = PerformOCRWithResult(datei, rot, engine).Result
+            If ergebnis Is Nothing Then Continue For
+            Dim score As Integer = BewerteSatzSprache(ergebnis.Text).BesterScore
+            If score > besterScore Then
+                besterScore = score
+                bestes = New OCRSeitenErgebnis With {.Text = ergebnis.Text, .Rotation = rot}
+            End If
+        Next
+        If bestes IsNot Nothing Then
+            bestes.Sprache = BestimmeSpracheUltraPräzise(bestes.Text, engine.RecognizerLanguage.LanguageTag)
+        End If
+        Return bestes
+    End Function
+
 #End Region
 
 End Class

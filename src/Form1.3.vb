@@ -14,11 +14,6 @@ Partial Public Class Form1
     '#####################################################
 
     '========================
-    ' Tastenstatus abfragen
-    '========================
-    Private Declare Function GetAsyncKeyState Lib "user32.dll" (ByVal vKey As Integer) As Short
-
-    '========================
     ' Programmmodus
     '========================
     '========================

@@ -540,6 +540,9 @@ Partial Public Class Form1
         End If
     End Sub
 
+    ' Seite aus der Bilddatei scanPfad statt vom Scanner (nichts im Programm setzt es).
+    Private ReadOnly settingsArchivFileToPage As Boolean = False
+
     ''' <summary>
     ''' Scannt eine Seite entweder mit Vorbereitung des Einzugs (NAPS2-Switches)
     ''' oder direkt im Option-Dialog (Standardverhalten).
@@ -558,18 +561,8 @@ Partial Public Class Form1
                 ScanKeepModalMatrix(adfAktiv, datei, outText, outLang, outLabel)
             End If
 
-            ' --- PageEnd!-Segmentierung ---
-            If outText.Length > 0 Then
-                ' Invoke waits for the UI thread, so the page is already inserted when the task
-                ' completes. Empty text inserts nothing and yields False.
-                Me.Invoke(New MethodInvoker(
-                Sub()
-                    FuegeFinalisierteADFSeiteEin(outText, outLang)
-                End Sub))
-                tcs.TrySetResult(True)
-            Else
-                tcs.TrySetResult(False)
-            End If
+            ' True only when the page was written; the caller inserts it.
+            tcs.TrySetResult(IO.File.Exists(datei))
         End Sub) With {.IsBackground = True}
 
         t.SetApartmentState(Threading.ApartmentState.STA)
@@ -578,6 +571,31 @@ Partial Public Class Form1
         Return tcs.Task
 
     End Function
+
+    ''' <summary>
+    ''' Scannt eine Seite über WIA in datei (ADF: Einzug, sonst Flachbett). Ein WIA-Fehler
+    ''' (Papier leer, kein Gerät) hinterlässt keine Datei.
+    ''' </summary>
+    Private Sub ScanKeepModalMatrix(adfAktiv As Boolean, datei As String, ByRef outText As String, ByRef outLang As String, ByRef outLabel As String)
+        outText = "" : outLang = "" : outLabel = ""
+        Try
+            Dim dlg = CreateObject("WIA.CommonDialog")
+            Dim dev = dlg.ShowSelectDevice(1, False, False)
+            dev.Properties("Document Handling Select").Value = If(adfAktiv, 1, 2)
+            Dim img = dlg.ShowTransfer(dev.Items(1), "{B96B3CAE-0728-11D3-9D7B-0000F81EF32E}", False)
+            If IO.File.Exists(datei) Then IO.File.Delete(datei)
+            img.SaveFile(datei)
+        Catch ex As Runtime.InteropServices.COMException
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Nimmt die Seite aus der Bilddatei scanPfad statt vom Scanner.
+    ''' </summary>
+    Private Sub ArchivFileToPageScan(adfAktiv As Boolean, datei As String, ByRef outText As String, ByRef outLang As String, ByRef outLabel As String)
+        outText = "" : outLang = "" : outLabel = ""
+        If IO.File.Exists(scanPfad) Then IO.File.Copy(scanPfad, datei, True)
+    End Sub
 
     ''' <summary>
     ''' The first page resets the whole document. Later pages are appended and expect their text to

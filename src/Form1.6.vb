@@ -295,9 +295,9 @@ Partial Public Class Form1
                         ' 18 is the length of "SeitenStartSaetze=". Likewise, 7 and 16 are the
                         ' lengths of the other two prefixes.
                         Dim parts = zeile.Substring(18).Split(";"c)
-                        For Each val In parts
+                        For Each teil In parts
                             Dim i As Integer
-                            If Integer.TryParse(val, i) Then seitenStartSaetze.Add(i)
+                            If Integer.TryParse(teil, i) Then seitenStartSaetze.Add(i)
                         Next
                     End If
                     If zeile.StartsWith("LesezeichenSatz=") Then

@@ -499,6 +499,73 @@ Partial Public Class Form1
 
     End Sub
 
+    ' Tastenzustand im Vorschaufenster (Erkennung von langem Druck)
+    Private tasteRechtsGedrueckt As Boolean = False
+    Private tasteLinksGedrueckt As Boolean = False
+    Private tasteHochGedrueckt As Boolean = False
+    Private tasteRunterGedrueckt As Boolean = False
+
+    ' Tonhöhe in Hz und Lautstärke in Prozent des Navigationstons
+    Private Const ton_aktion_start As Integer = 880
+    Private Const lautstaerke_navigations_ton As Integer = 50
+
+    ''' <summary>
+    ''' Beendet, was gerade gesprochen wird, bevor eine neue Aktion beginnt.
+    ''' </summary>
+    Private Sub AktiviereNeueAktion()
+        synthesizer.SpeakAsyncCancelAll()
+    End Sub
+
+    ''' <summary>
+    ''' Springt richtung * anzahl Sätze weiter, innerhalb des Textes, und liest ab dort.
+    ''' </summary>
+    Private Sub SpringeZuSatz(richtung As Integer, anzahl As Integer)
+        If saetze.Length = 0 Then Exit Sub
+        aktuellerSatzIndex = Math.Max(0, Math.Min(saetze.Length - 1, aktuellerSatzIndex + richtung * anzahl))
+        UpdateSatzStartInRTB()
+        wortIndexImSatz = 0
+        StarteLesen()
+    End Sub
+
+    ''' <summary>
+    ''' Geht anzahl Seiten zurück (negativ: vor) und liest ab dem Anfang dieser Seite.
+    ''' </summary>
+    Private Sub TasteHoch(anzahl As Integer)
+        If seitenStartSaetze.Count = 0 OrElse saetze.Length = 0 Then Exit Sub
+        Dim seite As Integer = Math.Max(0, Math.Min(seitenStartSaetze.Count - 1, ErmittleAktuelleSeite() - anzahl))
+        aktuellerSatzIndex = seitenStartSaetze(seite)
+        UpdateSatzStartInRTB()
+        ZeigeSeitenanfangOben()
+        wortIndexImSatz = 0
+        StarteLesen()
+    End Sub
+
+    Private Sub TasteRunter(anzahl As Integer)
+        TasteHoch(-anzahl)
+    End Sub
+
+    ''' <summary>
+    ''' Spielt einen Ton: frequenz in Hz, dauer in ms, lautstaerke in Prozent. Fehler bleiben still.
+    ''' </summary>
+    Private Sub Beep(frequenz As Integer, dauer As Integer, lautstaerke As Integer)
+        Try
+            Const abtastrate As Integer = 22050
+            Dim anzahl As Integer = abtastrate * dauer \ 1000
+            Using ms As New MemoryStream(), w As New BinaryWriter(ms)
+                w.Write(System.Text.Encoding.ASCII.GetBytes("RIFF")) : w.Write(36 + anzahl * 2)
+                w.Write(System.Text.Encoding.ASCII.GetBytes("WAVEfmt ")) : w.Write(16)
+                w.Write(CShort(1)) : w.Write(CShort(1)) : w.Write(abtastrate) : w.Write(abtastrate * 2)
+                w.Write(CShort(2)) : w.Write(CShort(16))
+                w.Write(System.Text.Encoding.ASCII.GetBytes("data")) : w.Write(anzahl * 2)
+                For i As Integer = 0 To anzahl - 1
+                    w.Write(CShort(Math.Sin(2 * Math.PI * frequenz * i / abtastrate) * 32767 * lautstaerke / 100))
+                Next
+                My.Computer.Audio.Play(ms.ToArray(), AudioPlayMode.Background)
+            End Using
+        Catch
+        End Try
+    End Sub
+
     Private Sub MerkeUebersetzungsAuftrag(seitenIndex As Integer, sprache As String, text As String)
 
         Dim uiSprache = lisaUICulture.TwoLetterISOLanguageName.ToUpper()

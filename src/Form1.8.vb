@@ -30,11 +30,6 @@ Partial Public Class Form1
         Public Property Text As String  ' übersetzter Text dieses Abschnitts
     End Class
 
-    Private Class SprachBewertung
-        Public Property Sprache As String = ""
-        Public Property BesterScore As Integer = 0
-        Public Property ZweiterScore As Integer = 0
-    End Class
     Private Class SprechAbschnitt
         Public Property Text As String = ""
         Public Property Sprache As String = ""

@@ -158,24 +158,24 @@ Partial Class Form1
     ''' </summary>
     Private Const EM_LINESCROLL As Integer = &HB6
 
-    <DllImport("user32.dll")>
     Private Shared Function SendMessage(hWnd As IntPtr, msg As Integer, wParam As IntPtr, lParam As IntPtr) As IntPtr
+        Return User32.SendMessage(hWnd, msg, wParam, lParam)
     End Function
 
     ''' <summary>
     ''' Only one window can be locked at a time. Passing IntPtr.Zero releases the lock, so every
     ''' lock needs a matching unlock.
     ''' </summary>
-    <DllImport("user32.dll")>
     Private Shared Function LockWindowUpdate(hWnd As IntPtr) As Boolean
+        Return User32.LockWindowUpdate(hWnd)
     End Function
 
     ''' <summary>
     ''' The high bit is set while the key is down, so a negative Short means the key is pressed at
     ''' the time of the call.
     ''' </summary>
-    <DllImport("user32.dll")>
     Private Shared Function GetAsyncKeyState(vKey As Integer) As Short
+        Return User32.GetAsyncKeyState(vKey)
     End Function
 
     Public Sub New()

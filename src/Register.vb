@@ -119,12 +119,27 @@ Partial Public Class Register
                             machineGuid.Trim().ToUpperInvariant()
 
         ' ==== SHA-256 Hash erzeugen ====
-        Dim hashBytes = System.Security.Cryptography.SHA256.HashData(System.Text.Encoding.UTF8.GetBytes(hardwareKombi))
-        Dim hashHex = Convert.ToHexString(hashBytes)
+        Dim hashBytes = System.Security.Cryptography.SHA256.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(hardwareKombi))
+        Dim hashHex = BitConverter.ToString(hashBytes).Replace("-", "")
 
-        ' ToHexString gives 64 uppercase hex digits, and only the first 16 are used. For example,
+        ' The hex string has 64 uppercase digits, and only the first 16 are used. For example,
         ' a hash starting "1A2B3C4D5E6F7081" gives "L6-1A2B-3C4D-5E6F-7081".
         Return $"L6-{hashHex.Substring(0, 4)}-{hashHex.Substring(4, 4)}-{hashHex.Substring(8, 4)}-{hashHex.Substring(12, 4)}"
+    End Function
+
+    ''' <summary>
+    ''' Erster Wert von eigenschaft in der WMI-Klasse klasse; "" bei jedem Fehler.
+    ''' </summary>
+    Private Shared Function LeseWmiWert(klasse As String, eigenschaft As String) As String
+        Try
+            Using suche As New ManagementObjectSearcher($"SELECT {eigenschaft} FROM {klasse}")
+                For Each eintrag As ManagementObject In suche.Get()
+                    Return Convert.ToString(eintrag(eigenschaft))
+                Next
+            End Using
+        Catch
+        End Try
+        Return ""
     End Function
 
     ' ==== Freischaltcode aus dem Lizenzcode erzeugen ====
