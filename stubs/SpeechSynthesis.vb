@@ -76,8 +76,6 @@ Namespace System.Speech.Synthesis
     Public Class SpeechSynthesizer
         Implements IDisposable
 
-        ' UTF-8 whatever locale the C library has, so umlauts reach the log.
-        Private Shared ReadOnly log As New StreamWriter(Console.OpenStandardOutput(), New UTF8Encoding(False)) With {.AutoFlush = True}
         Private Shared ReadOnly installed As New Lazy(Of ReadOnlyCollection(Of InstalledVoice))(AddressOf ReadVoices)
         ' Nothing when the creating thread had no context: events are then raised on the worker, in order.
         Private ReadOnly context As SynchronizationContext = SynchronizationContext.Current
@@ -89,6 +87,11 @@ Namespace System.Speech.Synthesis
 
         Public Event SpeakProgress As EventHandler(Of SpeakProgressEventArgs)
         Public Event SpeakCompleted As EventHandler(Of SpeakCompletedEventArgs)
+
+        ' The log is UTF-8 whatever locale the C library has, so umlauts reach it.
+        Shared Sub New()
+            Console.OutputEncoding = New UTF8Encoding(False)
+        End Sub
 
         Public Sub New()
             Dim ui = CultureInfo.CurrentUICulture
@@ -170,7 +173,8 @@ Namespace System.Speech.Synthesis
             Dim cancelled As Boolean
             Try
                 If Not p.CancelSignal.IsSet Then
-                    log.WriteLine($"[{p.Voice?.Name}] {p.Text}")
+                    Console.WriteLine($"[{p.Voice?.Name}] {p.Text}")
+                    Console.Out.Flush()
                     ' about 200 ms a word at Rate 0, a third of that at 10, three times at -10
                     Dim pause = TimeSpan.FromMilliseconds(200 * Math.Pow(3, -p.Rate / 10))
                     For Each word As Match In Regex.Matches(p.Text, "\w+(?:['’-]\w+)*")
