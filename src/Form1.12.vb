@@ -79,6 +79,8 @@ Partial Public Class Form1
                 End If
 
                 FuegeFinalisierteADFSeiteEin(seitenText, ergebnis.Sprache)
+                ' Reading starts with the first page; later pages are appended while it reads.
+                If adfGeladeneSeiten = 0 Then StarteLesen()
                 ' Counts only pages with text, so skipped pages never affect the first-page
                 ' check.
                 adfGeladeneSeiten += 1
