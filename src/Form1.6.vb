@@ -222,7 +222,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub btnTextImport_Click(sender As Object, e As EventArgs)
+    Private Sub btnTextImport_Click(sender As Object, e As EventArgs) Handles btnTextImport.Click
         Using ofd As New OpenFileDialog
             ofd.Title = LISA6.Systemtexte.DIALOG_OPEN_TEXT_TITLE
             ofd.Filter = LISA6.Systemtexte.DIALOG_OPEN_TEXT_FILTER
@@ -250,8 +250,8 @@ Partial Public Class Form1
 
             Select Case Path.GetExtension(dateiname).ToLower
                 Case ".txt"
-                    ' Encoding.Default is UTF-8 on .NET 8.
-                    Huell = File.ReadAllText(dateiname, Encoding.Default)
+                    ' UTF-8, as Encoding.Default is on .NET 8 (on .NET Framework it is the ANSI code page).
+                    Huell = File.ReadAllText(dateiname, Encoding.UTF8)
                 Case ".doc", ".docx"
                     Huell = LadeWordText(dateiname)
                 Case Else
@@ -403,11 +403,11 @@ Partial Public Class Form1
         Finally
             If wordDoc IsNot Nothing Then
                 wordDoc.Close(False)
-                Marshal.ReleaseComObject(wordDoc)
+                If Marshal.IsComObject(wordDoc) Then Marshal.ReleaseComObject(wordDoc)
             End If
             If wordApp IsNot Nothing Then
                 wordApp.Quit()
-                Marshal.ReleaseComObject(wordApp)
+                If Marshal.IsComObject(wordApp) Then Marshal.ReleaseComObject(wordApp)
             End If
         End Try
         Return Wort

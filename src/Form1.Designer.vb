@@ -22,6 +22,7 @@ Partial Class Form1
     Friend WithEvents liboArchiv As ListBox
     Friend WithEvents lblPageFrom As Label
     Friend WithEvents lbFonts As ListBox
+    Friend WithEvents btnTextImport As Button
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
@@ -49,6 +50,7 @@ Partial Class Form1
         Me.lbWWW = New System.Windows.Forms.Label()
         Me.lbMode = New System.Windows.Forms.Label()
         Me.lblPageFrom = New System.Windows.Forms.Label()
+        Me.btnTextImport = New System.Windows.Forms.Button()
         Me.TPanel1.SuspendLayout()
         Me.TPanel2.SuspendLayout()
         Me.Panel3.SuspendLayout()
@@ -349,6 +351,7 @@ Partial Class Form1
         Me.Panel5.Controls.Add(Me.lbWWW, 1, 0)
         Me.Panel5.Controls.Add(Me.lbMode, 2, 0)
         Me.Panel5.Controls.Add(Me.lblPageFrom, 3, 0)
+        Me.Panel5.Controls.Add(Me.btnTextImport, 4, 0)
         Me.Panel5.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Panel5.Location = New System.Drawing.Point(3, 529)
         Me.Panel5.Name = "Panel5"
@@ -404,6 +407,19 @@ Partial Class Form1
         Me.lblPageFrom.Size = New System.Drawing.Size(86, 20)
         Me.lblPageFrom.TabIndex = 6
         Me.lblPageFrom.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'btnTextImport
+        '
+        Me.btnTextImport.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.btnTextImport.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnTextImport.Font = New System.Drawing.Font("Segoe UI Symbol", 9.0!)
+        Me.btnTextImport.ForeColor = System.Drawing.Color.White
+        Me.btnTextImport.Location = New System.Drawing.Point(371, 0)
+        Me.btnTextImport.Margin = New System.Windows.Forms.Padding(3, 0, 3, 0)
+        Me.btnTextImport.Name = "btnTextImport"
+        Me.btnTextImport.Size = New System.Drawing.Size(131, 20)
+        Me.btnTextImport.TabIndex = 7
+        Me.btnTextImport.Text = "Text importieren"
         '
         'Form1
         '
