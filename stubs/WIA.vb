@@ -1,6 +1,6 @@
 ' Stand-in for the WIA scanner (Windows Image Acquisition, a device). The pages are the image files
 ' of the folder named by the environment variable LISA6_SCANNER, taken one per transfer in name
-' order, from the glass or the feeder alike. Without the folder there is no device; when no page
+' order, from the glass or the feeder alike; another folder is another stack of paper. Without the folder there is no device; when no page
 ' is left the feeder is empty. The errors are the COMExceptions that WIA raises for these cases.
 Imports System.Drawing
 Imports System.Drawing.Imaging
@@ -15,8 +15,8 @@ Namespace WIA
         Private Const WIA_ERROR_PAPER_EMPTY As Integer = &H80210003
         Private Const WIA_S_NO_DEVICE_AVAILABLE As Integer = &H80210015
 
-        ' Pages already taken, shared by every dialog of the program.
-        Private Shared genommen As Integer = 0
+        ' Pages already taken from each folder, shared by every dialog of the program.
+        Private Shared ReadOnly genommen As New Dictionary(Of String, Integer)
 
         Public Function ShowSelectDevice(deviceType As Integer, alwaysSelectDevice As Boolean, cancelError As Boolean) As Device
             Dim ordner = Environment.GetEnvironmentVariable("LISA6_SCANNER")
@@ -30,10 +30,11 @@ Namespace WIA
             Dim seiten = Directory.GetFiles(item.Ordner).
                 Where(Function(d) {".jpg", ".jpeg", ".png", ".bmp", ".tif", ".tiff", ".gif"}.Contains(Path.GetExtension(d).ToLowerInvariant())).
                 OrderBy(Function(d) d, StringComparer.Ordinal).ToList()
-            SyncLock GetType(CommonDialog)
-                If genommen >= seiten.Count Then Throw New COMException("Kein Papier im Scanner.", WIA_ERROR_PAPER_EMPTY)
-                genommen += 1
-                Return New ImageFile(seiten(genommen - 1))
+            SyncLock genommen
+                Dim naechste As Integer = If(genommen.ContainsKey(item.Ordner), genommen(item.Ordner), 0)
+                If naechste >= seiten.Count Then Throw New COMException("Kein Papier im Scanner.", WIA_ERROR_PAPER_EMPTY)
+                genommen(item.Ordner) = naechste + 1
+                Return New ImageFile(seiten(naechste))
             End SyncLock
         End Function
 

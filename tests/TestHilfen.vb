@@ -46,8 +46,13 @@ Public Module TestHilfen
         settings.GetType().GetProperty(name).SetValue(settings, wert)
     End Sub
 
-    ''' <summary>A fresh working folder (the program's C:\LISA6\… names live there) and no registry entry.</summary>
+    ''' <summary>
+    ''' A fresh working folder (the program's C:\LISA6\… names live there), no registry entry, and
+    ''' German as the user's language, as the README starts the program.
+    ''' </summary>
     Public Function NeuerArbeitsordner() As String
+        Globalization.CultureInfo.DefaultThreadCurrentUICulture = New Globalization.CultureInfo("de-DE")
+        Thread.CurrentThread.CurrentUICulture = Globalization.CultureInfo.DefaultThreadCurrentUICulture
         Dim ordner = Path.Combine(Path.GetTempPath(), "lisa6-test-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(ordner, "C:\LISA6\Scans"))
         Directory.CreateDirectory(Path.Combine(ordner, "C:\LISA6\Archiv"))
