@@ -117,6 +117,13 @@ Partial Public Class Form1
         Select Case key
             Case Keys.D1, Keys.D3, Keys.NumPad1, Keys.NumPad3
                 aktuellerModus = ProgrammModus.Stoppmodus
+                ' After reading to the end the index stands behind the last sentence: step from
+                ' behind its last word.
+                If aktuellerSatzIndex >= saetze.Length Then
+                    aktuellerSatzIndex = saetze.Length - 1
+                    UpdateSatzStartInRTB()
+                    wortIndexImSatz = Regex.Matches(saetze(aktuellerSatzIndex), "\b\w+\b").Count
+                End If
                 Dim w = Regex.Matches(saetze(aktuellerSatzIndex), "\b\w+\b")
                 If key = Keys.NumPad1 Or key = Keys.D1 Then
                     ' Stepping back from the first word goes to the last word of the previous
