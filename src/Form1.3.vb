@@ -632,7 +632,7 @@ Partial Public Class Form1
                     If aktuellerSatzIndex = 0 Then
                         spulGrenzeErreicht = True
                         My.Computer.Audio.Stop()
-                        SageSystemMeldung(LISA6.Systemtexte.MSG_TEXT_START, False)
+                        SageSystemMeldung(LISA6.Systemtexte.MSG_TEXT_START, True)
                     End If
                 End If
             ElseIf spulRichtung = 1 AndAlso aktuellerSatzIndex < saetze.Length - 1 Then
@@ -650,7 +650,7 @@ Partial Public Class Form1
                 If aktuellerSatzIndex = saetze.Length - 1 Then
                     spulGrenzeErreicht = True
                     My.Computer.Audio.Stop()
-                    SageSystemMeldung(LISA6.Systemtexte.MSG_TEXT_END, False)
+                    SageSystemMeldung(LISA6.Systemtexte.MSG_TEXT_END, True)
                 End If
             End If
         End If
