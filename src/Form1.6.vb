@@ -521,7 +521,9 @@ Partial Public Class Form1
     End Sub
 
     Private Sub tbFontSize_ValueChanged(sender As Object, e As EventArgs) Handles tbFontSize.ValueChanged
-        If rtbOCR Is Nothing Then Exit Sub   ' Falls noch nicht vorhanden ist!'
+        ' Mono reports the Designer's Minimum as a change while the form is built, before it has a
+        ' handle; that change must not overwrite the stored size.
+        If rtbOCR Is Nothing OrElse Not IsHandleCreated Then Exit Sub   ' Falls noch nicht vorhanden ist!'
         ' Schriftgröße im RichTextBox setzen
         Dim selStart = rtbOCR.SelectionStart
         Dim selLength = rtbOCR.SelectionLength
