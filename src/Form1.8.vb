@@ -262,12 +262,15 @@ Partial Public Class Form1
         Next
 
         ' The report file next to the executable is overwritten on each call and then opened in
-        ' the default program through the shell.
+        ' the default program through the shell (under Mono, which refuses to shell-execute a
+        ' document, through the desktop's xdg-open).
         pfad = Path.Combine(Application.StartupPath, "LISA_Sprachanalyse.txt")
         File.WriteAllText(pfad, sb.ToString(), Encoding.UTF8)
 
+        Dim unix As Boolean = Environment.OSVersion.Platform = PlatformID.Unix
         Process.Start(New ProcessStartInfo() With {
-     .FileName = pfad,
+     .FileName = If(unix, "xdg-open", pfad),
+     .Arguments = If(unix, """" & pfad & """", ""),
      .UseShellExecute = True
     })
 
