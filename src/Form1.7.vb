@@ -560,7 +560,8 @@ Partial Public Class Form1
                 For i As Integer = 0 To anzahl - 1
                     w.Write(CShort(Math.Sin(2 * Math.PI * frequenz * i / abtastrate) * 32767 * lautstaerke / 100))
                 Next
-                My.Computer.Audio.Play(ms.ToArray(), AudioPlayMode.Background)
+                ' A stream of its own that stays open: Mono reads it only after Play has returned.
+                My.Computer.Audio.Play(New MemoryStream(ms.ToArray()), AudioPlayMode.Background)
             End Using
         Catch
         End Try
