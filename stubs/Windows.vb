@@ -1,7 +1,6 @@
 ' Stands in for WinRT's Windows.* APIs (Windows only): Windows.Storage, Windows.Graphics.Imaging,
 ' Windows.Globalization and Windows.Media.Ocr, with OCR done by Debian's tesseract.
 ' Only the members LISA6 calls are here; Task-returning members replace WinRT's async operations.
-Imports System.Diagnostics
 Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports System.Globalization
@@ -251,8 +250,8 @@ Namespace Windows.Media.Ocr
                                 Dim png = Path.Combine(Path.GetTempPath(), "lisa-ocr-" & Guid.NewGuid().ToString("N") & ".png")
                                 Try
                                     bitmap.Bild.Save(png, ImageFormat.Png)
-                                    Dim ausgabe = Tesseract("""" & png & """ stdout -l " & tessSprache)
-                                    Dim zeilen = ausgabe.Split({ChrW(10), ChrW(13), ChrW(12)}, StringSplitOptions.RemoveEmptyEntries)
+                                    Dim erkannt = Ausgabe("tesseract", """" & png & """ stdout -l " & tessSprache)
+                                    Dim zeilen = erkannt.Split({ChrW(10), ChrW(13), ChrW(12)}, StringSplitOptions.RemoveEmptyEntries)
                                     Return New OcrResult(String.Join(" ", zeilen.Select(Function(z) z.Trim()).Where(Function(z) z <> "")))
                                 Finally
                                     Try
@@ -266,25 +265,10 @@ Namespace Windows.Media.Ocr
         ' Codes from "tesseract --list-langs" (first line is a heading); empty when tesseract cannot run.
         Private Shared Function InstallierteSprachen() As HashSet(Of String)
             Try
-                Return New HashSet(Of String)(Tesseract("--list-langs").Split({ChrW(10), ChrW(13)}, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(Function(z) z.Trim()))
+                Return New HashSet(Of String)(Ausgabe("tesseract", "--list-langs").Split({ChrW(10), ChrW(13)}, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(Function(z) z.Trim()))
             Catch
                 Return New HashSet(Of String)()
             End Try
-        End Function
-
-        ' Runs tesseract and returns its standard output (UTF-8).
-        Private Shared Function Tesseract(argumente As String) As String
-            Dim info As New ProcessStartInfo("tesseract", argumente) With {
-                .UseShellExecute = False, .CreateNoWindow = True,
-                .RedirectStandardOutput = True, .RedirectStandardError = True,
-                .StandardOutputEncoding = Encoding.UTF8, .StandardErrorEncoding = Encoding.UTF8}
-            Using p = Process.Start(info)
-                Dim fehler = p.StandardError.ReadToEndAsync()
-                Dim ausgabe = p.StandardOutput.ReadToEnd()
-                p.WaitForExit()
-                If p.ExitCode <> 0 Then Throw New InvalidOperationException("tesseract " & argumente & ": " & fehler.Result.Trim())
-                Return ausgabe
-            End Using
         End Function
     End Class
 

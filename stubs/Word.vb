@@ -2,11 +2,9 @@
 ' "Word.Application"). Documents.Open reads the file's text as Word's Content.Text gives it, each
 ' paragraph ended by a carriage return: a .docx from the paragraphs of word/document.xml, a .doc
 ' from what Debian's catdoc prints.
-Imports System.Diagnostics
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Runtime.InteropServices
-Imports System.Text
 Imports System.Xml.Linq
 
 Namespace Word
@@ -45,17 +43,7 @@ Namespace Word
 
         ' catdoc prints one paragraph a line (-w: no wrapping), in UTF-8 (-d utf-8).
         Private Shared Function LeseDoc(datei As String) As String
-            Dim info As New ProcessStartInfo("catdoc", "-w -d utf-8 """ & datei & """") With {
-                .UseShellExecute = False, .CreateNoWindow = True,
-                .RedirectStandardOutput = True, .RedirectStandardError = True,
-                .StandardOutputEncoding = Encoding.UTF8, .StandardErrorEncoding = Encoding.UTF8}
-            Using p = Process.Start(info)
-                Dim fehler = p.StandardError.ReadToEndAsync()
-                Dim ausgabe = p.StandardOutput.ReadToEnd()
-                p.WaitForExit()
-                If p.ExitCode <> 0 Then Throw New COMException("catdoc: " & fehler.Result.Trim())
-                Return ausgabe.Replace(vbLf, vbCr)
-            End Using
+            Return Ausgabe("catdoc", "-w -d utf-8 """ & datei & """").Replace(vbLf, vbCr)
         End Function
     End Class
 
