@@ -203,6 +203,9 @@ Partial Public Class Form1
             ' Bestehende Prüfungsmarken auslöschen
             aufgeschobeneSeitenPruefungen.Clear()
 
+            ' A superseded translation offer below restores the shown document and its archive file.
+            Dim bisherigerText As String = rtbOCR.Text
+            Dim bisherigeArchivDatei As String = aktuelleArchivDatei
             ' The document is replaced, so it no longer belongs to an archive file.
             aktuelleArchivDatei = ""
             rtbOCR.Text = bereinigterText
@@ -212,7 +215,11 @@ Partial Public Class Form1
             Else
                 Dim nurOCRText As String = bereinigterText
                 bereinigterText = Await PruefeUebersetzungsAngebot(erkannteSpracheKuerzel, bereinigterText)
-                If bereinigterText Is Nothing Then Return
+                If bereinigterText Is Nothing Then
+                    rtbOCR.Text = bisherigerText
+                    aktuelleArchivDatei = bisherigeArchivDatei
+                    Return
+                End If
                 rtbOCR.Text = bereinigterText
                 If bereinigterText <> nurOCRText Then
                     erkannteSprache = lisaUICulture.TwoLetterISOLanguageName.ToUpper()

@@ -111,6 +111,31 @@ Public Class ScanTests
     End Sub
 
     <Fact>
+    Public Sub Scan_AbgeloestesUebersetzungsangebot_LaesstDokumentStehen()
+        Using f = NeuesProgramm()
+            LegeSeitenEin(Seite1, Seite2)
+            RufeUndWarte(f, "StarteOcrProzess", False)
+            ' a proxy on this machine that never answers keeps the internet check of the English page open
+            Dim stumm As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            stumm.Start()
+            Dim proxyVorher = Environment.GetEnvironmentVariable("https_proxy")
+            Environment.SetEnvironmentVariable("https_proxy", "http://127.0.0.1:" & CType(stumm.LocalEndpoint, Net.IPEndPoint).Port)
+            Try
+                Dim aufgabe = CType(Rufe(f, "StarteOcrProzess", False), Threading.Tasks.Task)
+                Assert.True(Warte(Function() Text(f) = Seite2, 60))
+                ' Home (archive) supersedes the offer: the document shown stays page 1
+                Rufe(f, "ProcessCmdKey", New Message(), Keys.Home)
+                Assert.True(Warte(Function() aufgabe.IsCompleted))
+                Assert.Equal(Seite1, Text(f))
+                Assert.Equal(2, CType(Feld(f, "saetze"), String()).Length)
+            Finally
+                Environment.SetEnvironmentVariable("https_proxy", proxyVorher)
+                stumm.Stop()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LeererScanner_UndLeereSeite_AendernNichts()
         Using f = NeuesProgramm(), log As New Sprachlog()
             LegeSeitenEin()
