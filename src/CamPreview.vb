@@ -331,7 +331,7 @@ Public Class CamPreview
 
     Private Sub CamPreview_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
 
-        If e.KeyCode = Keys.LControlKey Then
+        If e.KeyCode = Keys.ControlKey Then
 
             Me.Hide()
 

@@ -836,9 +836,9 @@ Partial Public Class Form1
         Dim keyCodeEnum As Keys = CType(keyCodeInt, Keys)
         Select Case keyCodeEnum
 
-            ' Pressing left Ctrl hides an open camera preview; releasing it shows the preview
-            ' again in Form1_KeyUp.
-            Case Keys.LControlKey
+            ' Pressing Ctrl (reported as ControlKey, left or right) hides an open camera preview;
+            ' releasing it shows the preview again in Form1_KeyUp.
+            Case Keys.ControlKey
                 ' ist strg gedrückt, weil cam preview gestartet werden soll?
 
                 ' offenes cam preview verstecken
@@ -858,7 +858,7 @@ Partial Public Class Form1
         Dim keyCodeEnum As Keys = CType(keyCodeInt, Keys)
         Select Case keyCodeEnum
 
-            Case Keys.LControlKey
+            Case Keys.ControlKey
                 ' ist strg gedrückt, weil cam preview gestartet werden soll?
                 If rbCamera.Checked Then
                     ' welche cam preview ist bereits offen?
