@@ -85,10 +85,16 @@ Public Class FormTranslate
             Dim hatTextarea As Boolean = JsonSerializer.Deserialize(Of Boolean)(textareaPresent)
 
             ' Without the textarea, a visible form button is clicked and this handler waits for
-            ' the next navigation.
+            ' the next navigation. When none has filled in the text 10 s later (a failed
+            ' navigation, or a click that does not navigate), the form closes as cancelled.
             If Not hatTextarea Then
                 Await webTranslate.CoreWebView2.ExecuteScriptAsync(
                 "var buttons=Array.from(document.querySelectorAll('button'));var b=buttons.find(x=>x.closest('form') && x.offsetParent!==null);if(b)b.click();")
+                Await Task.Delay(10000)
+                If navigationWirdVerarbeitet OrElse Me.IsDisposed OrElse Not Me.Visible Then Return
+                UebersetzterText = ""
+                Me.DialogResult = DialogResult.Cancel
+                Me.Close()
                 Return
             End If
 
@@ -111,7 +117,7 @@ Public Class FormTranslate
             For versuch As Integer = 1 To 20
                 Await Task.Delay(500)
                 json = Await webTranslate.CoreWebView2.ExecuteScriptAsync(
-            "JSON.stringify((function(){var blocks=Array.from(document.querySelectorAll('[data-language-for-alternatives]')).filter(e=>e.offsetParent!==null).map(e=>e.innerText.trim()).filter(t=>t!=='');if(blocks.length>0)return blocks.join(' ');var spans=Array.from(document.querySelectorAll('span.ryNqvb, span.HwtZe')).filter(e=>e.offsetParent!==null).map(e=>e.innerText.trim()).filter(t=>t!=='');return spans.join(' ');})())")
+            "(function(){var blocks=Array.from(document.querySelectorAll('[data-language-for-alternatives]')).filter(e=>e.offsetParent!==null).map(e=>e.innerText.trim()).filter(t=>t!=='');if(blocks.length>0)return blocks.join(' ');var spans=Array.from(document.querySelectorAll('span.ryNqvb, span.HwtZe')).filter(e=>e.offsetParent!==null).map(e=>e.innerText.trim()).filter(t=>t!=='');return spans.join(' ');})()")
 
                 Dim parsed = JsonSerializer.Deserialize(Of String)(json)
 
