@@ -217,7 +217,8 @@ Public Class CamPreview
 
             Using frame As New Mat()
 
-                If Not camera.Read(frame) OrElse frame.Empty() Then Exit Sub
+                ' A minimised window has a zero client size, which no bitmap can have.
+                If Not camera.Read(frame) OrElse frame.Empty() OrElse pbCameraPreview.ClientSize.Width = 0 OrElse pbCameraPreview.ClientSize.Height = 0 Then Exit Sub
 
                 Dim bmpTemp As Bitmap
                 Dim pic As Image
