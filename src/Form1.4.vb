@@ -658,6 +658,10 @@ Partial Public Class Form1
                 satzSprachen.Add("")
             Next
             AktualisiereSatzSprachenMitKontext(sprache)
+            ' mlSatzAbschnitte stays parallel to saetze: one entry per new sentence.
+            For i As Integer = alteSatzAnzahl To saetze.Length - 1
+                mlSatzAbschnitte.Add(ErzeugeMLAbschnitte(saetze(i), satzSprachen(i)))
+            Next
             sprechAbschnitte.AddRange(AnalysiereSprechAbschnitteFuerSeite(text, seitenAnzahl, rtbPos, sprache, alteSatzAnzahl))
             seitenAnzahl += 1
             SpieleNotifySound()

@@ -329,19 +329,20 @@ Partial Public Class Form1
     ''' </summary>
     Private Async Function FinalisiereADFSeiteAsync(index As Integer) As Task(Of Boolean)
 
-        ' Only one page is finalized at a time. A concurrent call returns False at once.
+        ' Only one page is finalized at a time. A concurrent call returns False at once, also
+        ' while the first still waits for its page.
         If adfFinalisierungAktiv Then Return False
-
-        ' Warten bis die Seite per OCR erkannt wurde.
-        While adfSeiten.Count <= index
-            ' Wenn das ADF-Dokument vollständig eingescannt ist und die OCR nicht mehr laeuft,
-            ' dann sofort aussteigen.
-            If adfScanAbgeschlossen AndAlso Not adfOcrAktiv Then Return False
-            Await Task.Delay(100)
-        End While
 
         adfFinalisierungAktiv = True
         Try
+            ' Warten bis die Seite per OCR erkannt wurde.
+            While adfSeiten.Count <= index
+                ' Wenn das ADF-Dokument vollständig eingescannt ist und die OCR nicht mehr laeuft,
+                ' dann sofort aussteigen.
+                If adfScanAbgeschlossen AndAlso Not adfOcrAktiv Then Return False
+                Await Task.Delay(100)
+            End While
+
             Dim adfSeite As ADFSeite = adfSeiten(index)
 
             If String.IsNullOrWhiteSpace(adfSeite.Text) Then Return False
