@@ -394,6 +394,14 @@ Partial Public Class Form1
             SageSystemMeldung(Systemtexte.MSG_DOCUMENT_END)
             Exit Sub
         End If
+        If sprechAbschnitte(aktuellerSprechAbschnittIndex).SatzIndex <> aktuellerSatzIndex Then
+            ' A sentence without a segment was skipped: satzStartInRTB moves to the segment's
+            ' sentence. UpdateSatzStartInRTB clears the segment index, so it is kept.
+            Dim gefundenerIndex As Integer = aktuellerSprechAbschnittIndex
+            aktuellerSatzIndex = sprechAbschnitte(gefundenerIndex).SatzIndex
+            UpdateSatzStartInRTB()
+            aktuellerSprechAbschnittIndex = gefundenerIndex
+        End If
         aktuellerSprechAbschnitt = sprechAbschnitte(aktuellerSprechAbschnittIndex)
         aktuellerSatzIndex = aktuellerSprechAbschnitt.SatzIndex
         erkannteSpracheKuerzel = aktuellerSprechAbschnitt.Sprache
