@@ -287,15 +287,16 @@ Partial Public Class Form1
                 Dim transform As New Windows.Graphics.Imaging.BitmapTransform With {
                     .Rotation = rot
                 }
-                Dim softwareBitmap = Await decoder.GetSoftwareBitmapAsync(
+                Using softwareBitmap = Await decoder.GetSoftwareBitmapAsync(
                     decoder.BitmapPixelFormat,
                     Windows.Graphics.Imaging.BitmapAlphaMode.Premultiplied,
                     transform,
                     Windows.Graphics.Imaging.ExifOrientationMode.RespectExifOrientation,
                     Windows.Graphics.Imaging.ColorManagementMode.ColorManageToSRgb)
 
-                ' 5) OCR durchführen und Result liefern
-                Return Await engine.RecognizeAsync(softwareBitmap)
+                    ' 5) OCR durchführen und Result liefern
+                    Return Await engine.RecognizeAsync(softwareBitmap)
+                End Using
             End Using
 
         Catch

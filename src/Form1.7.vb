@@ -494,6 +494,7 @@ Partial Public Class Form1
 
             ' Ressource bereinigen
             pic.Image.Dispose()
+            .Dispose()
 
         End With
 

@@ -9,6 +9,7 @@ Partial Class Register
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            If disposing Then registerSynthesizer.Dispose()
         Finally
             MyBase.Dispose(disposing)
         End Try

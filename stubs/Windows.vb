@@ -97,10 +97,16 @@ Namespace Windows.Graphics.Imaging
 
     ''' <summary>Holds the decoded and rotated image as a 32-bit System.Drawing.Bitmap.</summary>
     Public NotInheritable Class SoftwareBitmap
+        Implements IDisposable
+
         Friend ReadOnly Property Bild As Bitmap
 
         Friend Sub New(bild As Bitmap)
             Me.Bild = bild
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Bild.Dispose()
         End Sub
     End Class
 
