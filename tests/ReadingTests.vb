@@ -167,6 +167,7 @@ Public Class ReadingTests
                 Rufe(f, "pbPreview_DoubleClick", f, EventArgs.Empty)   ' returns when the window is closed
             End Using
             Assert.Equal({1, 2, 3, 0, 0}, indizes)
+            Rufe(f, "AktiviereNeueAktion")   ' the last sentence read is not to reach the next test's log
         End Using
     End Sub
 
