@@ -619,7 +619,7 @@ Partial Public Class Form1
     Private Sub FuegeFinalisierteADFSeiteEin(text As String, sprache As String)
         ' Uses the rotation stored for the page being loaded, or 0 degrees when there is no record
         ' for it.
-        letzteRotation = If(adfGeladeneSeiten < adfSeiten.Count, adfSeiten(adfGeladeneSeiten).Rotation, Windows.Graphics.Imaging.BitmapRotation.Clockwise0Degrees)
+        letzteRotation = If(adfGeladeneSeiten < adfSeiten.Count, adfSeiten(adfGeladeneSeiten).Rotation, Windows.Graphics.Imaging.BitmapRotation.None)
 
         If adfGeladeneSeiten = 0 Then
             aktuelleArchivDatei = ""

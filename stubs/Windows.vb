@@ -63,10 +63,8 @@ End Namespace
 
 Namespace Windows.Graphics.Imaging
 
-    ''' <summary>Clockwise0Degrees is the same value as None.</summary>
     Public Enum BitmapRotation
         None = 0
-        Clockwise0Degrees = 0
         Clockwise90Degrees = 1
         Clockwise180Degrees = 2
         Clockwise270Degrees = 3
