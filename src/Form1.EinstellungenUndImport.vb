@@ -539,7 +539,6 @@ Partial Public Class Form1
         lbFontSize.Text = LISA6.Systemtexte.LABEL_FONT_SIZE.Replace("{value}", tbFontSize.Value.ToString())
 
         ' >>>  Settings sofort und dauerhaft setzen!
-        lbFontSize.Text = LISA6.Systemtexte.LABEL_FONT_SIZE.Replace("{value}", tbFontSize.Value.ToString())
         My.Settings.myFontSize = tbFontSize.Value
         My.Settings.Save()
 

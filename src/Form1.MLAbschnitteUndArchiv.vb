@@ -457,9 +457,7 @@ Partial Public Class Form1
             AddHandler previewWin.KeyDown,
                 Sub(s2 As Object, e2 As KeyEventArgs)
                     ' Arrow keys keep navigating the main form's text while the preview is open.
-                    Dim kc As Integer = e2.KeyCode
-                    Dim enumKeyCode As Keys = CType(kc, Keys)
-                    Select Case enumKeyCode
+                    Select Case e2.KeyCode
                         Case Keys.Right
                             ' Erkennung von langem Druck
                             tasteRechtsGedrueckt = True
@@ -486,7 +484,7 @@ Partial Public Class Form1
                 End Sub
 
             ' Felder zusammenbauen und anzeigen
-            .Controls.Add(CType(pic, Control))
+            .Controls.Add(pic)
 
             ' ShowDialog blocks until the window closes, so the copied image is disposed only
             ' afterwards.
@@ -833,9 +831,7 @@ Partial Public Class Form1
 
     Private Sub Form1_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
 
-        Dim keyCodeInt As Integer = e.KeyCode
-        Dim keyCodeEnum As Keys = CType(keyCodeInt, Keys)
-        Select Case keyCodeEnum
+        Select Case e.KeyCode
 
             ' Pressing Ctrl (reported as ControlKey, left or right) hides an open camera preview;
             ' releasing it shows the preview again in Form1_KeyUp.
@@ -855,9 +851,7 @@ Partial Public Class Form1
 
     Private Sub Form1_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
 
-        Dim keyCodeInt As Integer = e.KeyCode
-        Dim keyCodeEnum As Keys = CType(keyCodeInt, Keys)
-        Select Case keyCodeEnum
+        Select Case e.KeyCode
 
             Case Keys.ControlKey
                 ' ist strg gedrückt, weil cam preview gestartet werden soll?

@@ -53,8 +53,7 @@ Partial Public Class Form1
             Dim insertSatzIdx As Integer = seitenStartSaetze(aktSeite)
             Dim neueSaetze As String() = ZerlegeSaetzeEinheitlich(bereinigterText)
             ' Saetze einfügen
-            Dim saetzeListe = New List(Of String)(saetze)
-            Dim saetzeListeNeu = New List(Of String)(saetzeListe)
+            Dim saetzeListeNeu = New List(Of String)(saetze)
             saetzeListeNeu.InsertRange(insertSatzIdx, neueSaetze)
             saetze = saetzeListeNeu.ToArray()
             ' Example: starts [0,5,9], aktSeite 1, three new sentences give [0,5,5,9] and after
