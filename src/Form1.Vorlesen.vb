@@ -5,7 +5,7 @@ Partial Public Class Form1
     Inherits Form
 
     ''' <summary>
-    ''' Runs while PageUp (33) or PageDown (34) is held. The high bit of GetAsyncKeyState means the
+    ''' Runs while PageUp or PageDown is held. The high bit of GetAsyncKeyState means the
     ''' key is down at the moment of the tick.
     ''' </summary>
     Private Sub tmrSeitenSpulen_Tick(sender As Object, e As EventArgs) Handles tmrSeitenSpulen.Tick
@@ -17,8 +17,8 @@ Partial Public Class Form1
 
         Dim taste As Boolean = False
         Select Case seitenSpulRichtung
-            Case -1 : taste = (GetAsyncKeyState(33) And &H8000S) <> 0
-            Case 1 : taste = (GetAsyncKeyState(34) And &H8000S) <> 0
+            Case -1 : taste = (GetAsyncKeyState(Keys.PageUp) And &H8000S) <> 0
+            Case 1 : taste = (GetAsyncKeyState(Keys.PageDown) And &H8000S) <> 0
         End Select
 
         If Not taste Then
