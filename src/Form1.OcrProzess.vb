@@ -167,7 +167,6 @@ Partial Public Class Form1
 
     End Function
 
-    'Lisa 6.0.1.11
     Private Async Function PruefeADFSeiteVorLesenAsync(
                                                       seitenIndex As Integer) As Task
 
@@ -246,7 +245,7 @@ Partial Public Class Form1
         lbMode.Text = STATUS_SCAN
 
         Try
-            If rbScanner.Checked AndAlso IstADFModus() Then  'Lisa 6.0.1.11
+            If rbScanner.Checked AndAlso IstADFModus() Then
                 adfSeiten.Clear()
                 SyncLock adfScanQueue
                     adfScanQueue.Clear()
@@ -255,7 +254,7 @@ Partial Public Class Form1
                 adfOcrAktiv = True
                 adfLaufAktiv = True
                 adfGeladeneSeiten = 0              'wird als gueltiger Startindex benoetigt beim ersten aufruf von StarteLesen()
-                adfFinalisierungAktiv = False   'LISA 6.0.1.11
+                adfFinalisierungAktiv = False
                 ' The queue worker runs alongside the scan loop and takes pages as adfQueueSignal
                 ' is released.
                 VerarbeiteADFScanQueueAsync()
@@ -299,7 +298,6 @@ Partial Public Class Form1
                 adfQueueSignal.Release()
 
             ElseIf rbScanner.Checked Then
-                'Lisa 4 Standard
                 Dim poCR4 As String = "C:\LISA6\Scans"
                 Dim adfTemp As String = Path.Combine(poCR4, $"ADF_{Guid.NewGuid():N}.jpg")
 
@@ -324,9 +322,6 @@ Partial Public Class Form1
 
     End Function
 
-    ''' <summary>
-    ''' Unter LISA 6.01.01.08 den Start vereinfacdht.
-    ''' </summary>
     Private Async Function FinalisiereADFSeiteAsync(index As Integer) As Task(Of Boolean)
 
         ' Only one page is finalized at a time. A concurrent call returns False at once, also

@@ -11,8 +11,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class Form1
     Inherits Form
 
-#Region "added by user"
-
     ''' <summary>
     ''' -1 marks that no highlight has been set yet, as distinct from a highlight starting at
     ''' position 0.
@@ -533,5 +531,4 @@ Partial Public Class Form1
         synthesizer.Rate = tbSpeed.Value
     End Sub
 
-#End Region
 End Class

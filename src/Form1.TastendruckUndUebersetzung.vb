@@ -25,7 +25,7 @@ Partial Public Class Form1
             Case Keys.NumPad0 : TogglePause() : Exit Sub
             Case Keys.NumPad2 : BuchstabiereWort() : Exit Sub
             Case Keys.NumPad5 : SageDatumUndZeit() : Exit Sub
-            Case Keys.Enter ' NEU: Start mit Enter
+            Case Keys.Enter ' Start mit Enter
                 If isScanning Then Exit Sub ' aktiver Scan läuft bereits
 
                 Dim inhaltVorhanden As Boolean = Not String.IsNullOrWhiteSpace(rtbOCR.Text)

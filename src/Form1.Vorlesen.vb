@@ -341,7 +341,7 @@ Partial Public Class Form1
         End If
 
         ' ==========================================================================
-        ' NEU: Prüfung für optimistisch angefügte Dokumente
+        ' Prüfung für optimistisch angefügte Dokumente
         ' ==========================================================================
         If seitenStartSaetze.Count > 0 Then
             Dim aktSeite As Integer = ErmittleAktuelleSeite()
@@ -356,8 +356,8 @@ Partial Public Class Form1
         End If
 
         ' ==========================================================================
-        ' NEU: ADF-Erkennung: Falls auf diese Seite noch nicht übersetzt wurde, 
-        '      muss dies erst nachgeholt werden, bevor vorgelesen wird kann
+        ' ADF-Erkennung: Falls auf diese Seite noch nicht übersetzt wurde,
+        ' muss dies erst nachgeholt werden, bevor vorgelesen wird kann
         ' ==========================================================================
         If adfLaufAktiv AndAlso seitenStartSaetze.Count > 0 Then
             Dim aktSeite As Integer = ErmittleAktuelleSeite()
@@ -637,12 +637,12 @@ Partial Public Class Form1
                 mlSatzAbschnitte.Add(ErzeugeMLAbschnitte(saetze(i), satzSprachen(i)))
             Next
 
-            ' NEU: Zähler zurücksetzen beim Start neuer Lesung
+            ' Zähler zurücksetzen beim Start neuer Lesung
             ResetNavigationsMarken()
             endScrollAktiv = False
             SpieleNotifySound()
         Else
-            ' NEU: Wichtig - speichere alte Sätze vor der Modifikation
+            ' Wichtig - speichere alte Sätze vor der Modifikation
             Dim alteSaetze = New List(Of String)(saetze)
 
             Dim alteSatzAnzahl = alteSaetze.Count
@@ -655,7 +655,7 @@ Partial Public Class Form1
             ' RTB-Startposition der neuen Seite
             Dim rtbPos = rtbOCR.TextLength - text.Length
 
-            ' NEU: Neue Sätze zu Arrays hinzufügen (nicht ersetzen!)
+            ' Neue Sätze zu Arrays hinzufügen (nicht ersetzen!)
             Dim kombinierteSaetze = New List(Of String)(alteSaetze)
             kombinierteSaetze.AddRange(neueSaetze)
             saetze = kombinierteSaetze.ToArray()
