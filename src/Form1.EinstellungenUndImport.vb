@@ -246,14 +246,14 @@ Partial Public Class Form1
             rtbOCR.Clear()
             ResetNavigationsMarken()
 
-            Dim Huell As String = ""
+            Dim dateiText As String = ""
 
             Select Case Path.GetExtension(dateiname).ToLower
                 Case ".txt"
                     ' UTF-8, as Encoding.Default is on .NET 8 (on .NET Framework it is the ANSI code page).
-                    Huell = File.ReadAllText(dateiname, Encoding.UTF8)
+                    dateiText = File.ReadAllText(dateiname, Encoding.UTF8)
                 Case ".doc", ".docx"
-                    Huell = LadeWordText(dateiname)
+                    dateiText = LadeWordText(dateiname)
                 Case Else
                     ' Exits for an unsupported format or empty text leave the reader cleared and
                     ' stopped.
@@ -264,16 +264,16 @@ Partial Public Class Form1
             ' Line breaks and tabs become spaces, so the whole text becomes one paragraph.
             ' Example: "a\r\n\r\nb" becomes "a b". Word paragraph marks (\r) are flattened the
             ' same way.
-            Huell = System.Text.RegularExpressions.Regex.Replace(Huell, "[\r\n\t]+", " ")
-            Huell = System.Text.RegularExpressions.Regex.Replace(Huell, "\s{2,}", " ").Trim()
-            If String.IsNullOrWhiteSpace(Huell) Then
+            dateiText = System.Text.RegularExpressions.Regex.Replace(dateiText, "[\r\n\t]+", " ")
+            dateiText = System.Text.RegularExpressions.Regex.Replace(dateiText, "\s{2,}", " ").Trim()
+            If String.IsNullOrWhiteSpace(dateiText) Then
                 MessageBox.Show(LISA6.Systemtexte.MSG_NO_READABLE_TEXT)
                 Exit Sub
             End If
-            rtbOCR.Text = Huell
+            rtbOCR.Text = dateiText
 
             ' -- Jetzt die Sätze bestimmen!
-            saetze = ZerlegeSaetzeEinheitlich(Huell)
+            saetze = ZerlegeSaetzeEinheitlich(dateiText)
             ' The sidecar file has the same base name as the document. Its lines are "Seiten=n",
             ' "SeitenStartSaetze=0;12;30" and "LesezeichenSatz=n".
             Dim infoPath As String = IO.Path.ChangeExtension(dateiname, ".info")
@@ -306,7 +306,7 @@ Partial Public Class Form1
                 Next
             End If
 
-            erkannteSpracheKuerzel = BestimmeSpracheUltraPräzise(Huell, "de-DE")
+            erkannteSpracheKuerzel = BestimmeSpracheUltraPräzise(dateiText, "de-DE")
             AktualisiereSatzSprachenMitKontext(erkannteSpracheKuerzel)
 
             ' -- Alle Sätze analysieren und mlSatzAbschnitte vorbereiten --
@@ -319,7 +319,7 @@ Partial Public Class Form1
 
             ' -- Sprechabschnitte komplett neu analysieren --
             sprechAbschnitte.Clear()
-            sprechAbschnitte.AddRange(AnalysiereSprechAbschnitteFuerSeite(Huell, 0, 0, erkannteSpracheKuerzel, 0))
+            sprechAbschnitte.AddRange(AnalysiereSprechAbschnitteFuerSeite(dateiText, 0, 0, erkannteSpracheKuerzel, 0))
 
             ' Seitenindex für jeden Abschnitt ermitteln
             For Each part In sprechAbschnitte
@@ -393,13 +393,13 @@ Partial Public Class Form1
     Private Function LadeWordText(dateiname As String) As String
         Dim wordApp As Object = Nothing
         Dim wordDoc As Object = Nothing
-        Dim Wort As String
+        Dim dokumentText As String
         Try
             ' Öffnen als generisches COM-Objekt, kein Microsoft.Office Referenzpaket nötig!
             wordApp = CreateObject("Word.Application")
             wordApp.Visible = False
             wordDoc = wordApp.Documents.Open(dateiname, ReadOnly:=True)
-            Wort = wordDoc.Content.Text
+            dokumentText = wordDoc.Content.Text
         Finally
             If wordDoc IsNot Nothing Then
                 wordDoc.Close(False)
@@ -410,7 +410,7 @@ Partial Public Class Form1
                 If Marshal.IsComObject(wordApp) Then Marshal.ReleaseComObject(wordApp)
             End If
         End Try
-        Return Wort
+        Return dokumentText
     End Function
 
     Private Function IstADFModus() As Boolean

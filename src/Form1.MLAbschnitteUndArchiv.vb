@@ -305,10 +305,10 @@ Partial Public Class Form1
             Dim innerText = satz.Substring(openPos + 1, closePos - openPos - 1).Trim()
             If innerText = "" Then Continue For
 
-            Dim lastWordLang As String = BestimmeMLSprache(innerText)
+            Dim zitatSprache As String = BestimmeMLSprache(innerText)
             ' An empty result means no language was found, and the quoted words keep their earlier
             ' tags.
-            If lastWordLang = "" Then Continue For ' keine Erkennung möglich
+            If zitatSprache = "" Then Continue For ' keine Erkennung möglich
 
             ' Alle Wörter im Ergebnis, deren Index zwischen Öffnung und Schließung liegen, auf diese Sprache setzen
             For j = 0 To wortMatches.Count - 1
@@ -316,7 +316,7 @@ Partial Public Class Form1
                 ' A word counts as quoted only if it starts strictly between the two marks. The
                 ' detected language then overrides every earlier correction for it.
                 If pos > openPos AndAlso pos < closePos Then
-                    ergebnis(j) = lastWordLang
+                    ergebnis(j) = zitatSprache
                 End If
             Next
         Next

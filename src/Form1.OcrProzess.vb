@@ -17,15 +17,15 @@ Partial Public Class Form1
 
             Try
                 Dim originalText As String = auftrag.Text
-                Dim gefundeneSprache As String = Await PruefeUebersetzungsAngebot(auftrag.Sprache, originalText)
+                Dim ersetzenderText As String = Await PruefeUebersetzungsAngebot(auftrag.Sprache, originalText)
 
                 ' Nothing ends the check here: the Finally still clears the flag, but the reading
                 ' position is not reset and reading is not restarted.
-                If gefundeneSprache Is Nothing Then Return
+                If ersetzenderText Is Nothing Then Return
 
                 ' Equal text means the translation was declined. Only the rebuild is skipped, and
                 ' reading still restarts at the page start below.
-                If gefundeneSprache <> originalText Then
+                If ersetzenderText <> originalText Then
                     Dim uiSprache As String = lisaUICulture.TwoLetterISOLanguageName.ToUpper()
 
                     ' 1. Satz-Liste aufbauen
@@ -62,7 +62,7 @@ Partial Public Class Form1
 
                     'UEbersetzten Text korrigieren
 
-                    saetzeProSeite(seitenIndex) = gefundeneSprache
+                    saetzeProSeite(seitenIndex) = ersetzenderText
 
                     ' An accepted translation is in the UI language.
                     seitenSpracheFallback(seitenIndex) = uiSprache
@@ -260,14 +260,14 @@ Partial Public Class Form1
                 VerarbeiteADFScanQueueAsync()
 
                 Dim seitenNummer As Integer = 0
-                Dim scanner As String = "C:\LISA6\Scans"
+                Dim scansOrdner As String = "C:\LISA6\Scans"
                 Dim adfTemp As String
 
                 Do
 
                     ' Each scan gets its own file, so a new scan never overwrites a page the
                     ' worker has not read yet.
-                    adfTemp = Path.Combine(scanner, $"ADF_{Guid.NewGuid():N}.jpg")    'einzigartiger Dateiname
+                    adfTemp = Path.Combine(scansOrdner, $"ADF_{Guid.NewGuid():N}.jpg")    'einzigartiger Dateiname
 
                     Dim hatWeitereSeite As Boolean = Await ScanneEineSeiteAsync(True, adfTemp)
 
@@ -298,12 +298,12 @@ Partial Public Class Form1
                 adfQueueSignal.Release()
 
             ElseIf rbScanner.Checked Then
-                Dim poCR4 As String = "C:\LISA6\Scans"
-                Dim adfTemp As String = Path.Combine(poCR4, $"ADF_{Guid.NewGuid():N}.jpg")
+                Dim scansOrdner As String = "C:\LISA6\Scans"
+                Dim adfTemp As String = Path.Combine(scansOrdner, $"ADF_{Guid.NewGuid():N}.jpg")
 
                 ' Einzelscan aufrufen.
-                Dim okCR4 As Boolean = Await ScanneEineSeiteAsync(False, adfTemp)
-                If okCR4 Then
+                Dim gescannt As Boolean = Await ScanneEineSeiteAsync(False, adfTemp)
+                If gescannt Then
                     Await VerarbeiteScanSeite(adfTemp, seiteAnfuegen)
                 End If
                 Try
@@ -359,22 +359,22 @@ Partial Public Class Form1
                 rtbOCR.AppendText(adfSeite.Text)
             End If
 
-            Dim gefundeneSprache As String = Await PruefeUebersetzungsAngebot(adfSeite.Sprache, adfSeite.Text)
+            Dim ersetzenderText As String = Await PruefeUebersetzungsAngebot(adfSeite.Sprache, adfSeite.Text)
             ' On Nothing the page text stays appended in the box, but it is not added to the
             ' sentence data.
-            If gefundeneSprache Is Nothing Then Return False
+            If ersetzenderText Is Nothing Then Return False
 
             Dim spracheDerSeite As String = adfSeite.Sprache
 
-            If gefundeneSprache <> originalText Then
+            If ersetzenderText <> originalText Then
                 'falls Benutzer übersetzt wünscht
                 rtbOCR.Select(abschnittsStart, originalLength)
-                rtbOCR.SelectedText = gefundeneSprache  'ersetzt originalText mit gefundeneSprache
+                rtbOCR.SelectedText = ersetzenderText  'ersetzt originalText mit ersetzenderText
                 rtbOCR.Select(abschnittsStart, 0)
                 spracheDerSeite = lisaUICulture.TwoLetterISOLanguageName.ToUpper()
             End If
 
-            FuegeFinalisierteADFSeiteEin(gefundeneSprache, spracheDerSeite)
+            FuegeFinalisierteADFSeiteEin(ersetzenderText, spracheDerSeite)
             ' adfGeladeneSeiten counts loaded pages, so it is one more than the index.
             adfGeladeneSeiten = index + 1
 

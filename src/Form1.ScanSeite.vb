@@ -77,27 +77,27 @@ Partial Public Class Form1
             aktuellerSatzIndex = insertSatzIdx
             wortIndexImSatz = 0
             ' RTB-OCR aus saetze neu aufbauen
-            Dim neueAbschnitteOrdered As New List(Of String)
+            Dim neueSeitenTexte As New List(Of String)
             ' seitenAnzahl is already incremented here, so the loop covers every page including
             ' the inserted one. The last page runs to saetze.Length.
             For sIdx As Integer = 0 To seitenAnzahl - 1
                 Dim vonSatz As Integer = seitenStartSaetze(sIdx)
                 Dim bisSatz As Integer = If(sIdx < seitenAnzahl - 1, seitenStartSaetze(sIdx + 1), saetze.Length)
-                neueAbschnitteOrdered.Add(String.Join(" ", saetze.Skip(vonSatz).Take(bisSatz - vonSatz)))
+                neueSeitenTexte.Add(String.Join(" ", saetze.Skip(vonSatz).Take(bisSatz - vonSatz)))
             Next
-            rtbOCR.Text = String.Join(Environment.NewLine & Environment.NewLine, neueAbschnitteOrdered)
+            rtbOCR.Text = String.Join(Environment.NewLine & Environment.NewLine, neueSeitenTexte)
             ' Sprechabschnitte: neue Analyse für Text der eingefügten Seite anstatt bestehende Intervalle verschieben
             Dim offset As Integer = (Environment.NewLine & Environment.NewLine).Length
             ' Text der eingefügten Seite, für die neue Analyse
-            Dim bestehendeSeitenAnalyse As String = neueAbschnitteOrdered(aktSeite)
+            Dim eingefuegterSeitenText As String = neueSeitenTexte(aktSeite)
             ' Startposition der eingefügten Seite
             Dim startNeueSeite As Integer = 0
             ' The inserted page starts after all earlier pages plus one separator each.
             For k As Integer = 0 To aktSeite - 1
-                startNeueSeite += neueAbschnitteOrdered(k).Length + offset
+                startNeueSeite += neueSeitenTexte(k).Length + offset
             Next
             ' Verschiebung der nachfolgenden Seiten
-            Dim startFolgeSeite As Integer = bestehendeSeitenAnalyse.Length + offset
+            Dim startFolgeSeite As Integer = eingefuegterSeitenText.Length + offset
             ' Sprechabschnitte ab der Einfügeseite: Seitenindex, Satzindex und Startposition anpassen
             For Each absch As SprechAbschnitt In sprechAbschnitte
                 ' This runs before the new sections are added, so only existing sections on the
@@ -109,7 +109,7 @@ Partial Public Class Form1
                 End If
             Next
             ' Sprechabschnitte für den eingefügten Text erzeugen
-            sprechAbschnitte.AddRange(AnalysiereSprechAbschnitteFuerSeite(bestehendeSeitenAnalyse, aktSeite, startNeueSeite, erkannteSprache, insertSatzIdx))
+            sprechAbschnitte.AddRange(AnalysiereSprechAbschnitteFuerSeite(eingefuegterSeitenText, aktSeite, startNeueSeite, erkannteSprache, insertSatzIdx))
             ' bestehende und neue Sprechabschnitte nach StartPosition gemeinsam neu sortieren
             sprechAbschnitte = sprechAbschnitte.OrderBy(Function(a) a.StartPosition).ToList()
             UpdateSatzStartInRTB()

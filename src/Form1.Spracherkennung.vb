@@ -382,8 +382,8 @@ Partial Public Class Form1
     ''' most votes.
     ''' </summary>
     Private Function ErmittleMLWortSprachen(satz As String) As List(Of String)
-        Dim worterRegex = System.Text.RegularExpressions.Regex.Matches(satz, "\b[\p{L}\p{N}ÄÖÜäöüß']+\b")
-        Dim worter = worterRegex.Cast(Of System.Text.RegularExpressions.Match)().
+        Dim worterMatches = System.Text.RegularExpressions.Regex.Matches(satz, "\b[\p{L}\p{N}ÄÖÜäöüß']+\b")
+        Dim worter = worterMatches.Cast(Of System.Text.RegularExpressions.Match)().
                       Select(Function(m) m.Value).
                       ToArray()
 

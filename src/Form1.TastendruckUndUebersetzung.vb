@@ -153,10 +153,10 @@ Partial Public Class Form1
     Private Async Function PruefeUebersetzungsAngebot(ByVal erkannteSprache As String, ByVal textZumUebersetzen As String) As Task(Of String)
 
         Dim vorgang = uebersetzungsVorgangsNummer
-        Dim lIso2 As String = lisaUICulture.TwoLetterISOLanguageName.ToUpper
+        Dim uiSprache As String = lisaUICulture.TwoLetterISOLanguageName.ToUpper
         ' When the text is already in the UI language, it is returned without an internet check.
         ' The comparison ignores case, e.g. "de" matches "DE".
-        If erkannteSprache.ToUpper = lIso2 Then Return textZumUebersetzen
+        If erkannteSprache.ToUpper = uiSprache Then Return textZumUebersetzen
 
         ' Internetprüfung
         Dim internetOk = Await IstInternetVerfuegbar()
@@ -169,16 +169,16 @@ Partial Public Class Form1
 
         Dim keyLanguage = erkannteSprache.ToUpper
 
-        Dim onnTheFly As Boolean
+        Dim uebersetzen As Boolean
 
         ' OnTheFly aktiviert
         If cbTranslate.Checked Then
             ' The checkbox forces translation without asking and stores no decision.
-            onnTheFly = True
+            uebersetzen = True
 
             ' Entscheidung für diese Sprache bekannt
         ElseIf uebersetzungsEntscheidungen.ContainsKey(keyLanguage) Then
-            onnTheFly = uebersetzungsEntscheidungen(keyLanguage)
+            uebersetzen = uebersetzungsEntscheidungen(keyLanguage)
 
         Else
             'Auswahlaufforderung
@@ -189,7 +189,7 @@ Partial Public Class Form1
             ' Ansage der Aufforderung
             SageSystemMeldung(Systemtexte.MSG_TRANSLATION_PROMPT.Replace("{language}", New CultureInfo(erkannteSprache.ToLower).DisplayName), True)
 
-            onnTheFly = Await auswahlTcs.Task
+            uebersetzen = Await auswahlTcs.Task
 
             ' Shared fields are cleared only if no newer prompt has replaced this source.
             If ReferenceEquals(uebersetzungsAuswahlTcs, auswahlTcs) Then
@@ -199,12 +199,12 @@ Partial Public Class Form1
 
             If vorgang <> uebersetzungsVorgangsNummer Then Return Nothing
             ' Entscheidung speichern
-            uebersetzungsEntscheidungen(keyLanguage) = onnTheFly
+            uebersetzungsEntscheidungen(keyLanguage) = uebersetzen
         End If
 
         If vorgang <> uebersetzungsVorgangsNummer Then Return Nothing
 
-        If Not onnTheFly Then Return textZumUebersetzen
+        If Not uebersetzen Then Return textZumUebersetzen
 
         ' Serialises translation dialogs. Release in Finally also covers the early Return and
         ' exceptions.

@@ -61,9 +61,9 @@ Public Class FormTranslate
         ' Far off-screen so the window stays invisible while the browser still loads and runs
         ' scripts.
         Me.Location = New Point(-32000, -32000)
-        Dim eledefox As Boolean = Await InitialisiereWebView2Async()
+        Dim webViewBereit As Boolean = Await InitialisiereWebView2Async()
 
-        If eledefox = False Then
+        If webViewBereit = False Then
             UebersetzterText = ""
             Me.DialogResult = DialogResult.Cancel
             Me.Close()
